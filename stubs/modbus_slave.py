@@ -4,9 +4,9 @@
 # With a command, runs it while the slave is up and exits with its exit code; without, serves until
 # stopped. Type the printed serial path into the window's port name field.
 import asyncio
+import os
 import subprocess
 import sys
-import os
 import threading
 import time
 
