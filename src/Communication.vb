@@ -426,8 +426,8 @@ err:
     Public Function Output_Serial(ByRef data() As Byte, ByVal qty As Integer) As Boolean
         Dim T As Double
         If (Serial_Port.IsOpen) Then
-            Serial_Port.Write(data, 0, qty)                     'Writes the data to the Serial Port.
             Data_Updated = False
+            Serial_Port.Write(data, 0, qty)                     'Writes the data to the Serial Port.
             ' DateAndTime.Timer counts seconds, so Time_Out in milliseconds is scaled. For
             ' example, 2000 gives a 2-second deadline.
             T = T + DateAndTime.Timer + (Time_Out * 0.001)       'Creates a loop to control the amount of time f (the T variable) the commands are forced to be looped through.
