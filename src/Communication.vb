@@ -24,6 +24,7 @@ Module Communication
     Public Output(256), RecvData(256) As Byte
 
     Private CRCHigh, CRCLow As Byte
+    Private Recv_Count, Reply_Length As Integer     'Bytes of the serial reply received so far, and its length when whole
 
 #End Region
 
@@ -181,7 +182,7 @@ err:
         ' If no port was opened, Comm_Type matches neither branch, nothing is sent, and False is
         ' returned.
         If (Comm_Type = "SERIAL") Then
-            If Output_Serial(Query, 8) Then
+            If Output_Serial(Query, 8, ReadQty * 2 + 5) Then
                 ' The reply is ID, function, byte count, then the data. For ReadQty = 3 the data
                 ' sits at indices 3 to 8, so the last data index is 3 * 2 + 2 = 8 and the CRC is
                 ' at 9 and 10.
@@ -274,7 +275,7 @@ err:
         Query(7) = CRCLow
 
         If Comm_Type = "SERIAL" Then
-            If Output_Serial(Query, 8) Then
+            If Output_Serial(Query, 8, 8) Then
                 ' A good reply echoes the 8-byte request, so the CRC over bytes 0 to 5 is compared
                 ' with bytes 6 and 7.
                 Call Calc_CRC(RecvData, 5)
@@ -363,7 +364,7 @@ err:
         Query(6 + (i - 1) + 2) = CRCLow
 
         If Comm_Type = "SERIAL" Then
-            If Output_Serial(Query, 9 + (i - 1)) Then           'This could be MESSED UP, but just A dded the empty space to the Query so that it is ok.
+            If Output_Serial(Query, 9 + (i - 1), 8) Then           'This could be MESSED UP, but just A dded the empty space to the Query so that it is ok.
                 ' For this function the device replies with the 8-byte echo of address and
                 ' quantity, so the same check as WriteOne applies.
                 Call Calc_CRC(RecvData, 5)
@@ -403,30 +404,33 @@ err:
     Public Sub Serial_Port_DataReceived(ByVal sender As Object, ByVal e As System.IO.Ports.SerialDataReceivedEventArgs) Handles Serial_Port.DataReceived
         'Serial port Input/Output operate asynchronously. When "code" sees a response in the Serial Port receive buffer it is
         'invoked here. -Hope this helps with the "code" coding.
-        'I added the a though to the sub. THis is just a counter for the loop.
-        Dim i As Integer
-        Array.Clear(RecvData, 0, 256) 'Clear the RecvData Array
+        'A reply can arrive in pieces, one event each. Recv_Count carries on from the last piece.
+        If Recv_Count = 0 Then Array.Clear(RecvData, 0, 256) 'Clear the RecvData Array
 
         'Reads the incoming data from the buffer
-        i = 0
         ' Bytes beyond the size of RecvData are still read and dropped, so the receive buffer is
         ' always drained.
         Do While (Serial_Port.BytesToRead > 0)
             Dim b As Byte = Convert.ToByte(Serial_Port.ReadByte())
-            If i < RecvData.Length Then
-                RecvData(i) = b
+            If Recv_Count < RecvData.Length Then
+                RecvData(Recv_Count) = b
             End If
-            i += 1
+            Recv_Count += 1
         Loop
 
-        ' Output_Serial waits on this flag.
-        Data_Updated = True     'Flags the main thread
+        ' Output_Serial waits on this flag until the reply is whole: the length it expects, or the
+        ' 5 bytes of an exception reply.
+        If Recv_Count >= Reply_Length Or (Recv_Count >= 5 And RecvData(1) >= &H80) Then
+            Data_Updated = True     'Flags the main thread
+        End If
     End Sub
 
-    Public Function Output_Serial(ByRef data() As Byte, ByVal qty As Integer) As Boolean
+    Public Function Output_Serial(ByRef data() As Byte, ByVal qty As Integer, ByVal reply_qty As Integer) As Boolean
         Dim T As Double
         If (Serial_Port.IsOpen) Then
             Data_Updated = False
+            Recv_Count = 0
+            Reply_Length = reply_qty
             Serial_Port.Write(data, 0, qty)                     'Writes the data to the Serial Port.
             ' DateAndTime.Timer counts seconds, so Time_Out in milliseconds is scaled. For
             ' example, 2000 gives a 2-second deadline.

@@ -1,7 +1,8 @@
 ''' <summary>
 ''' Stand-in for System.IO.Ports.SerialPort, compiled in only off Windows: Mono's SerialPort cannot
 ''' open a pseudo-terminal and never raises DataReceived. PortName is a device path; stty sets the
-''' line, and a background thread reads it and raises DataReceived as bytes arrive.
+''' line, and a background thread reads it and raises DataReceived for each byte, as a real port
+''' does when a reply comes in over the line at a normal baud rate.
 ''' </summary>
 Public Class SerialPort
     Public Event DataReceived As IO.Ports.SerialDataReceivedEventHandler
@@ -76,14 +77,12 @@ Public Class SerialPort
         Try
             Do While Port Is Input
                 Count = CType(Port, IO.FileStream).Read(Buffer, 0, Buffer.Length)
-                If Count > 0 Then
+                For i = 0 To Count - 1
                     SyncLock Received
-                        For i = 0 To Count - 1
-                            Received.Enqueue(Buffer(i))
-                        Next
+                        Received.Enqueue(Buffer(i))
                     End SyncLock
                     RaiseEvent DataReceived(Me, Nothing)
-                End If
+                Next
             Loop
         Catch ex As ObjectDisposedException
         End Try
