@@ -214,7 +214,7 @@ err:
         ElseIf (Comm_Type = "ETH") Then
             ' No CRC check on this path. Output_Ethernet strips the 6-byte header, so RecvData has
             ' the same layout as a serial reply without the CRC, and the same indices apply.
-            Call Output_Ethernet(Query, 8)
+            If Not Output_Ethernet(Query, 8) Then Return False
             Dim i As Integer 'This is my shot at a temp variable
             For i = 0 To ReadQty - 1
                 Data(i) = RecvData(i * 2 + 3)
@@ -293,7 +293,7 @@ err:
                 Return False
             End If
         ElseIf Comm_Type = "ETH" Then
-            Call Output_Ethernet(Query, 8)
+            If Not Output_Ethernet(Query, 8) Then Return False
             If RecvData(1) < &H80 Then
                 Return True
             Else
@@ -383,7 +383,7 @@ err:
             End If
         ElseIf Comm_Type = "ETH" Then
             ' The length includes the 2 CRC bytes, which Output_Ethernet drops.
-            Call Output_Ethernet(Query, 9 + (i - 1))         'Same as above
+            If Not Output_Ethernet(Query, 9 + (i - 1)) Then Return False 'Same as above
             If RecvData(1) < &H80 Then
                 Return True
             Else
@@ -450,17 +450,17 @@ err:
         End If                                                      'a boolean Function, the value has to be true or false.
     End Function
 
-    Public Sub Output_Ethernet(ByRef data() As Byte, ByVal qty As Integer)
+    Public Function Output_Ethernet(ByRef data() As Byte, ByVal qty As Integer) As Boolean
         ' qty + 4 bytes: a 6-byte header, then the message without its last 2 CRC bytes. For qty =
         ' 8, 6 + 6 = 12 bytes are sent. Bytes 2 and 3 stay 0 from allocation.
         Dim Query(qty + 3) As Byte
 
         Dim NetStrm As NetworkStream                    'Used from the Network Namespace
         Dim RecieveBuffer(1024) As Byte
-        NetStrm = ETH_Port.GetStream()
 
-        'Check if the ETH_Port is connected.
+        'Check if the ETH_Port is connected. GetStream throws on a client that is not.
         If ETH_Port.Connected Then
+            NetStrm = ETH_Port.GetStream()
 
             If NetStrm.CanRead And NetStrm.CanWrite Then
                 Dim Temp_Int32 As Int32
@@ -482,10 +482,19 @@ err:
                     Query(Temp_Int32) = data(Temp_Int32 - 6)
                 Next
 
-                NetStrm.Write(Query, 0, qty + 4)                        'Send Query over Network Stream
+                Try
+                    NetStrm.Write(Query, 0, qty + 4)                    'Send Query over Network Stream
+                Catch Ex As IO.IOException
+                    Return False                                        'The slave dropped the link
+                End Try
 
                 Dim BytesRead As Integer
-                BytesRead = NetStrm.Read(RecieveBuffer, 0, 1024)        'Get Response
+                Try
+                    BytesRead = NetStrm.Read(RecieveBuffer, 0, 1024)    'Get Response
+                Catch Ex As IO.IOException
+                    timeoutError = 1                                    'No reply within ReceiveTimeout
+                    Return False
+                End Try
 
                 Dim LastIndex As Integer
                 ' RecieveBuffer(5) is the length low byte, so + 5 gives the last frame index. For
@@ -497,6 +506,7 @@ err:
 
                     RecvData(Temp_Int32 - 6) = RecieveBuffer(Temp_Int32)
                 Next
+                Output_Ethernet = BytesRead > 0                         'A link that the slave closed reads 0 bytes
 
             Else
                 MsgBox("Error with Ethernet port. Re-open Port")
@@ -504,7 +514,7 @@ err:
 
             End If
         End If
-    End Sub
+    End Function
 
     Public Sub Calc_CRC(ByRef Output() As Byte, ByVal Count As Integer)
         'Generator polynomial for MODBUS crc

@@ -35,7 +35,8 @@ def context():
 async def serve(ctx):
     await asyncio.gather(
         StartAsyncSerialServer(context=ctx, framer=ModbusRtuFramer, port=SLAVE_END, baudrate=9600),
-        StartAsyncTcpServer(context=ctx, address=("127.0.0.1", TCP_PORT)),
+        StartAsyncTcpServer(context=ctx, address=("127.0.0.1", TCP_PORT),
+                            ignore_missing_slaves=True),
     )
 
 

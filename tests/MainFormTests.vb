@@ -87,8 +87,10 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
-    Public Sub Slave_That_Does_Not_Answer_On_Serial_Times_Out()
+    Public Sub Slave_That_Does_Not_Answer_Times_Out_On_Both_Links()
         Open_Serial_Link("300")
+        Assert.Contains("Time-out", Request(Form.btnRead, "7", "3", "0", "1"))
+        Open_Ethernet_Link(TcpPort)
         Assert.Contains("Time-out", Request(Form.btnRead, "7", "3", "0", "1"))
     End Sub
 
@@ -99,8 +101,10 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
-    Public Sub Ethernet_With_Nothing_Listening_Does_Not_Open()
+    Public Sub Ethernet_With_Nothing_Listening_Does_Not_Open_And_Sends_Nothing()
+        Open_Ethernet_Link(TcpPort)
         Assert.Contains("did not open", Open_Ethernet_Link("5021"))
+        Assert.Contains("no link is open", Request(Form.btnRead, "1", "3", "0", "1"))
     End Sub
 
 End Class
