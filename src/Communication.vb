@@ -426,17 +426,16 @@ err:
     End Sub
 
     Public Function Output_Serial(ByRef data() As Byte, ByVal qty As Integer, ByVal reply_qty As Integer) As Boolean
-        Dim T As Double
+        Dim T As Stopwatch
         If (Serial_Port.IsOpen) Then
             Data_Updated = False
             Recv_Count = 0
             Reply_Length = reply_qty
             Serial_Port.Write(data, 0, qty)                     'Writes the data to the Serial Port.
-            ' DateAndTime.Timer counts seconds, so Time_Out in milliseconds is scaled. For
-            ' example, 2000 gives a 2-second deadline.
-            T = T + DateAndTime.Timer + (Time_Out * 0.001)       'Creates a loop to control the amount of time f (the T variable) the commands are forced to be looped through.
+            ' Time_Out is in milliseconds. A Stopwatch, unlike DateAndTime.Timer, does not wrap at midnight.
+            T = Stopwatch.StartNew()       'Creates a loop to control the amount of time f (the T variable) the commands are forced to be looped through.
 
-            Do While (Not Data_Updated) And (T > DateAndTime.Timer)    'Do while Data_Updated is false and T is grater the Timer.
+            Do While (Not Data_Updated) And (T.ElapsedMilliseconds < Time_Out)    'Do while Data_Updated is false and T is under the time-out.
                 ' Keeps the form responsive and lets the wait loop see Data_Updated change.
                 Application.DoEvents()
             Loop
@@ -556,9 +555,9 @@ err:
     ''' A busy wait that keeps pumping window messages until the time is up.
     ''' </summary>
     Public Sub Delay_Miliseconds(ByVal Miliseconds As Integer)
-        Dim EndTime As Double
-        EndTime = DateAndTime.Timer + (Miliseconds / 1000)
-        Do While (EndTime > DateAndTime.Timer)
+        Dim Elapsed As Stopwatch
+        Elapsed = Stopwatch.StartNew()
+        Do While (Elapsed.ElapsedMilliseconds < Miliseconds)
             Application.DoEvents()
         Loop
     End Sub
