@@ -108,7 +108,7 @@ err:
     Public Function Open_ETH(ByVal ETH_IP_Addr As String, ByVal PortNumber As Integer, ByVal TimeOut As Integer) As Boolean
         Dim Ex As Exception
 
-        If ETH_Port.Connected Then Call ETH_Port.Close()
+        Call ETH_Port.Close()
 
         ETH_IP_Addr = ETH_IP_Addr
         Try
