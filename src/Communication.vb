@@ -432,7 +432,7 @@ err:
             Recv_Count = 0
             Reply_Length = reply_qty
             Serial_Port.Write(data, 0, qty)                     'Writes the data to the Serial Port.
-            ' Time_Out is in milliseconds. A Stopwatch, unlike DateAndTime.Timer, does not wrap at midnight.
+            ' Time_Out is in milliseconds. For example, 2000 gives a 2-second deadline.
             T = Stopwatch.StartNew()       'Creates a loop to control the amount of time f (the T variable) the commands are forced to be looped through.
 
             Do While (Not Data_Updated) And (T.ElapsedMilliseconds < Time_Out)    'Do while Data_Updated is false and T is under the time-out.
