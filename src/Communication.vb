@@ -106,11 +106,8 @@ err:
     '   Reason:
     '------------------------------------------------------------------
     Public Function Open_ETH(ByVal ETH_IP_Addr As String, ByVal PortNumber As Integer, ByVal TimeOut As Integer) As Boolean
-        Dim Ex As Exception
-
         Call ETH_Port.Close()
 
-        ETH_IP_Addr = ETH_IP_Addr
         Try
             ' The constructor connects right away. The timeouts set afterwards govern only send
             ' and receive, not the connect.
@@ -118,7 +115,7 @@ err:
             Time_Out = TimeOut
             ETH_Port.ReceiveTimeout = TimeOut
             ETH_Port.SendTimeout = TimeOut
-        Catch Ex
+        Catch
             ' Leaves an unconnected client in ETH_Port, so Connected is False and the function
             ' returns False.
             ETH_Port = New TcpClient
