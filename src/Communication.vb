@@ -195,7 +195,7 @@ err:
                         ' and RecvData(4) = &H2C give 300.
                         Data(i) = RecvData(i * 2 + 3)       'Changed to start reading at the third element, since the first 2 are the device ID and func
                         Data(i) <<= 8
-                        Data(i) = CType((CType(Data(i), UInt16) + RecvData(i * 2 + 4)), UInt16)    'Changed to only do the Data(i) and RecvData(i) cause the datatypes were different.
+                        Data(i) += RecvData(i * 2 + 4)
                     Next
                     ' The device sets the top bit of the function code to signal an exception, and
                     ' byte 2 then holds the exception code.
@@ -216,7 +216,7 @@ err:
             For i = 0 To ReadQty - 1
                 Data(i) = RecvData(i * 2 + 3)
                 Data(i) <<= 8
-                Data(i) = CType((CType(Data(i), UInt16) + RecvData(i * 2 + 4)), UInt16)    'Changed to only do the Data(i) and RecvData(i) cause the datatypes were different.
+                Data(i) += RecvData(i * 2 + 4)
             Next
             If RecvData(1) < &H80 Then
                 Return True
