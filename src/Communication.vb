@@ -254,18 +254,14 @@ err:
         Query(0) = Convert.ToByte(SlaveID)      'The device ID of the Slave
         Query(1) = Funct                        'The function code of the message
 
-        Dim TempAddress As UInt16
-        TempAddress = Address                   'The address to be written to
-        Query(3) = Convert.ToByte(TempAddress And &HFF)     'The Lo byte of the address starting
-        TempAddress >>= &H8
-        Query(2) = Convert.ToByte(TempAddress And &HFF)     'The Hi byte of the address starting
+        Query(3) = Convert.ToByte(Address And &HFF)         'The Lo byte of the address starting
+        Address >>= &H8
+        Query(2) = Convert.ToByte(Address And &HFF)         'The Hi byte of the address starting
 
-        Dim TempData As UInt16
-        TempData = Data                                     'The Value that will be written to the address
         ' The value is sent high byte at 4, low byte at 5.
-        Query(5) = Convert.ToByte(TempData And &HFF)        'Changed Query(6) to (5)
-        TempData >>= 8
-        Query(4) = Convert.ToByte(TempData And &HFF)        'Changed Query(5) to (4)
+        Query(5) = Convert.ToByte(Data And &HFF)            'Changed Query(6) to (5)
+        Data >>= 8
+        Query(4) = Convert.ToByte(Data And &HFF)            'Changed Query(5) to (4)
 
         Call Calc_CRC(Query, 5)                             'Calculate CRC value of message
         Query(6) = CRCHigh
