@@ -316,23 +316,20 @@ err:
     '------------------------------------------------------------------
     Public Function WriteMultiple(ByVal Funct As Byte, ByVal SlaveID As Integer, ByVal StartAddr As UInt16, ByRef Data() As UInt16, ByVal Qty As UInt16) As Boolean
         'Save this is a note Commands can't be sent for more than 8 outlets/switches/relays at once.
-        Dim i, Adjusted_Qty As UInt16
+        Dim i As UInt16
         Dim Query(128) As Byte
-        Dim temp As UInt16
+        Dim DataIndex, RegisterValue As UInt16
 
         exceptionError = 0
         crcError = 0
         timeoutError = 0
 
-        Dim TempStartAddr As UInt16
-        TempStartAddr = StartAddr               'Don't know if this is needed
-
         Query(0) = Convert.ToByte(SlaveID)      'The device ID of the Slave
         Query(1) = Funct                        'The function code of the message
 
-        Query(3) = Convert.ToByte(TempStartAddr And &HFF)   'Address that will start to be written to 
-        TempStartAddr >>= 8
-        Query(2) = Convert.ToByte(TempStartAddr And &HFF)
+        Query(3) = Convert.ToByte(StartAddr And &HFF)       'Address that will start to be written to 
+        StartAddr >>= 8
+        Query(2) = Convert.ToByte(StartAddr And &HFF)
 
         Query(4) = 0                            'The Quantity of Coils Hi byte
         Query(5) = Convert.ToByte(Qty)          'The Quantity of Coils Lo byte
@@ -342,15 +339,15 @@ err:
 
         ' i steps 1, 3, 5 and ends at Qty * 2 + 1. For Qty = 3, i - 1 = 6, the data ends at index
         ' 12, the CRC goes at 13 and 14, and 15 bytes are sent. Qty * 2 must fit in a byte.
-        For i = 1 To Convert.ToByte(Qty * 2) Step 2              'Current Value = i
-            ' temp starts at 0 by default and indexes Data, one element per pass.
-            TempStartAddr = Data(temp)
+        For i = 1 To Qty * 2 Step 2              'Current Value = i
+            ' DataIndex starts at 0 by default and indexes Data, one element per pass.
+            RegisterValue = Data(DataIndex)
             ' Each value goes high byte at 6 + i, low byte at 7 + i, right after the byte count at
             ' index 6.
-            Query(7 + i) = Convert.ToByte(TempStartAddr And &HFF)
-            TempStartAddr >>= 8
-            Query(6 + i) = Convert.ToByte(TempStartAddr And &HFF)
-            temp += Convert.ToUInt16(1)
+            Query(7 + i) = Convert.ToByte(RegisterValue And &HFF)
+            RegisterValue >>= 8
+            Query(6 + i) = Convert.ToByte(RegisterValue And &HFF)
+            DataIndex += 1
         Next
         Call Calc_CRC(Query, 6 + (i - 1))            'The CRC is calculated from the element to the last byte of data
         Query(6 + (i - 1) + 1) = CRCHigh
