@@ -173,8 +173,8 @@ err:
         Query(5) = Convert.ToByte(ReadQty)                  'The Quantity of Coils Lo byte
 
         Call Calc_CRC(Query, 5)                             'Calculate CRC value of message
-        Query(6) = CRCHigh
-        Query(7) = CRCLow
+        Query(6) = CRCLow
+        Query(7) = CRCHigh
 
         ' If no port was opened, Comm_Type matches neither branch, nothing is sent, and False is
         ' returned.
@@ -186,7 +186,7 @@ err:
                 NumOfBytes = ReadQty * 2 + 2                'Index of the last data byte of the response
                 Call Calc_CRC(RecvData, NumOfBytes)
 
-                If ((CRCHigh <> RecvData(NumOfBytes + 1)) Or (CRCLow <> RecvData(NumOfBytes + 2))) Then
+                If ((CRCLow <> RecvData(NumOfBytes + 1)) Or (CRCHigh <> RecvData(NumOfBytes + 2))) Then
                     crcError = 1
                 Else
                     Dim i As Integer 'This is my shot at a temp variable
@@ -264,8 +264,8 @@ err:
         Query(4) = Convert.ToByte(Data And &HFF)            'Changed Query(5) to (4)
 
         Call Calc_CRC(Query, 5)                             'Calculate CRC value of message
-        Query(6) = CRCHigh
-        Query(7) = CRCLow
+        Query(6) = CRCLow
+        Query(7) = CRCHigh
 
         If Comm_Type = "SERIAL" Then
             If Output_Serial(Query, 8, 8) Then
@@ -273,7 +273,7 @@ err:
                 ' with bytes 6 and 7.
                 Call Calc_CRC(RecvData, 5)
 
-                If ((CRCHigh <> RecvData(6)) Or (CRCLow <> RecvData(7))) Then
+                If ((CRCLow <> RecvData(6)) Or (CRCHigh <> RecvData(7))) Then
                     crcError = 1
                 Else
                     If RecvData(1) < &H80 Then
@@ -350,8 +350,8 @@ err:
             DataIndex += 1
         Next
         Call Calc_CRC(Query, 6 + (i - 1))            'The CRC is calculated from the element to the last byte of data
-        Query(6 + (i - 1) + 1) = CRCHigh
-        Query(6 + (i - 1) + 2) = CRCLow
+        Query(6 + (i - 1) + 1) = CRCLow
+        Query(6 + (i - 1) + 2) = CRCHigh
 
         If Comm_Type = "SERIAL" Then
             If Output_Serial(Query, 9 + (i - 1), 8) Then           'This could be MESSED UP, but just A dded the empty space to the Query so that it is ok.
@@ -359,7 +359,7 @@ err:
                 ' quantity, so the same check as WriteOne applies.
                 Call Calc_CRC(RecvData, 5)
 
-                If ((CRCHigh <> RecvData(6)) Or (CRCLow <> RecvData(7))) Then
+                If ((CRCLow <> RecvData(6)) Or (CRCHigh <> RecvData(7))) Then
                     crcError = 1
                 Else
                     If RecvData(1) < &H80 Then
@@ -534,10 +534,9 @@ err:
             Next
         Next
 
-        ' CRCHigh gets the low-order byte of the CRC and CRCLow the high-order byte, so storing
-        ' CRCHigh first puts the low byte on the wire first, as Modbus RTU expects.
-        CRCHigh = Convert.ToByte(CRC Mod &H100)
-        CRCLow = Convert.ToByte(CRC \ &H100)
+        ' Modbus RTU sends the low-order byte of the CRC first, so callers store CRCLow first.
+        CRCLow = Convert.ToByte(CRC Mod &H100)
+        CRCHigh = Convert.ToByte(CRC \ &H100)
 
     End Sub
 
